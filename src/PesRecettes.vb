@@ -369,7 +369,7 @@ Public Class PesRecettes
                         ligne = Split(NligneInd, "|")
                         ' Each individual invoice line must split into at least 47 fields (index
                         ' 46).
-                        aAller.PES_Facture.FactureIndiv(Cpt) = ToFactureIndiv(ligne(0), ligne(1), ligne(2), ligne(3), ligne(4), ligne(5), ligne(6), ligne(6), ligne(8), ligne(9), ligne(10), ligne(11), ligne(12), ligne(13), ligne(14), ligne(15), ligne(16), ligne(17), ligne(18), ligne(19), ligne(20), ligne(21), ligne(22), ligne(23), ligne(24), ligne(25), ligne(26), ligne(27), ligne(28), ligne(29), ligne(30), ligne(31), ligne(32), ligne(33), ligne(34), ligne(35), ligne(37), ligne(36), ligne(38), ligne(39), ligne(40), ligne(41), ligne(42), ligne(43), ligne(44), ligne(45), ligne(46))
+                        aAller.PES_Facture.FactureIndiv(Cpt) = ToFactureIndiv(ligne(0), ligne(1), ligne(2), ligne(3), ligne(4), ligne(5), ligne(6), ligne(7), ligne(8), ligne(9), ligne(10), ligne(11), ligne(12), ligne(13), ligne(14), ligne(15), ligne(16), ligne(17), ligne(18), ligne(19), ligne(20), ligne(21), ligne(22), ligne(23), ligne(24), ligne(25), ligne(26), ligne(27), ligne(28), ligne(29), ligne(30), ligne(31), ligne(32), ligne(33), ligne(34), ligne(35), ligne(37), ligne(36), ligne(38), ligne(39), ligne(40), ligne(41), ligne(42), ligne(43), ligne(44), ligne(45), ligne(46))
                         Try
                             NligneInd = LineInput(Ofich2a)
                         Catch
