@@ -3,8 +3,7 @@ Imports System.Reflection
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' Un jeu d'essai : les fichiers d'export dans un dossier neuf (M14EXP et dossier courant), puis
-' l'export lancé par la fenêtre PesRecettes comme le programme la lance. Les messages affichés
-' sont relevés et fermés par une minuterie.
+' l'export lancé par startRct.Main. Les messages affichés sont relevés et fermés par une minuterie.
 Public Class Essai
     Public Const NonSigne As String = "C:\Helios\ASAP.xml"
     Public Const Signe As String = "C:\Helios\SigneASAP.xml"
@@ -40,17 +39,14 @@ Public Class Essai
         File.WriteAllLines(Path.Combine(Dossier, "exp", nom), lignes.Select(Function(l) String.Join("|", l)))
     End Sub
 
-    ' Écrit les fichiers, montre la fenêtre (son Load exporte puis la ferme) et rend le fichier
-    ' non signé, ou Nothing s'il n'y en a pas.
+    ' Écrit les fichiers, lance le programme (la fenêtre exporte dans son Load puis se ferme) et
+    ' rend le fichier non signé, ou Nothing s'il n'y en a pas.
     Function Lance() As XDocument
         Ecrit()
-        Dim fenetre As New PesRecettes
-        startRct.Recettes = fenetre
-        fenetre.Exercice.Text = "2026"
         Using minuterie As New Timer With {.Interval = 50}
             AddHandler minuterie.Tick, AddressOf Releve
             minuterie.Start()
-            fenetre.Show()
+            startRct.Main({Dossier & "/", "2026"})
         End Using
         Return If(File.Exists(NonSigne), XDocument.Load(NonSigne), Nothing)
     End Function

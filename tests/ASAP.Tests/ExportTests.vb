@@ -2,12 +2,9 @@ Public Class ExportTests
 
     <Fact>
     Sub Main_exporte_puis_ferme_le_programme()
-        Dim essai As New Essai
-        essai.Ecrit()
-        startRct.Main({essai.Dossier & "/docs/", "2026"})
+        Assert.NotNull(New Essai().Lance())
         Assert.True(startRct.Recettes.IsDisposed)
         Assert.Equal("2026", startRct.Recettes.Exercice.Text)
-        Assert.True(File.Exists(Essai.NonSigne))
     End Sub
 
     <Fact>
