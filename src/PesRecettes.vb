@@ -51,6 +51,7 @@ Public Class PesRecettes
         Nligne = LectRecette("0001", Ofich)
         ' An empty or unreadable first line ends the run before anything is built or written.
         If Trim(Nligne) = "" Then
+            FileClose(Ofich)
             Exit Sub
         Else
             dsp = Split(Nligne, "|")
@@ -102,6 +103,7 @@ Public Class PesRecettes
             ' The second line is required. Without it nothing is serialized and no file is
             ' written.
             If Trim(Nligne) = "" Then
+                FileClose(Ofich)
                 Exit Sub
             End If
 
@@ -134,6 +136,7 @@ Public Class PesRecettes
             aAller.EnTetePES.CodCol.V = dsp(3)
             aAller.EnTetePES.CodBud.V = dsp(4)
             aAller.EnTetePES.LibelleColBud.V = dsp(5)
+            FileClose(Ofich)
             Ofich = FreeFile()
             Dim Cpt As Integer = 0
 
@@ -148,6 +151,7 @@ Public Class PesRecettes
                 Catch
                     Nligne = ""
                 End Try
+                FileClose(Ofich)
                 Contenu.Text = Nligne
                 Me.Refresh()
                 Application.DoEvents()
@@ -197,7 +201,7 @@ Public Class PesRecettes
 
                         ligne = Split(NligneTiers, "|")
                         ' Each tiers line must split into at least 24 fields. Fewer raises an
-                        ' index error that the outer handler swallows.
+                        ' index error that the outer handler reports.
                         aAller.PES_Facture.Tiers(Cpt) = ToTier(ligne(0), ligne(1), ligne(2), ligne(3), ligne(4), ligne(5), ligne(6), ligne(7), ligne(8), ligne(9), ligne(10), ligne(11), ligne(12), ligne(13), ligne(14), ligne(15), ligne(16), ligne(17), ligne(18), ligne(19), ligne(20), ligne(21), ligne(22), ligne(23))
                         Try
                             NligneTiers = LineInput(Ofich1)
@@ -213,10 +217,11 @@ Public Class PesRecettes
                         Application.DoEvents()
                         Cpt = Cpt + 1
                     Loop
+                    FileClose(Ofich1)
 
                     ' Nligne still holds the single RECETTEFC line, because the tiers loop reads
                     ' into NligneTiers instead. That line must split into at least 36 fields
-                    ' (index 35), or the outer handler drops the invoice block.
+                    ' (index 35), or the outer handler reports an error.
                     dsp = Split(Nligne, "|")
 
                     aAller.PES_Facture.Annee.V = dsp(0) 'Exercice 
@@ -381,10 +386,14 @@ Public Class PesRecettes
                         Application.DoEvents()
                         Cpt = Cpt + 1
                     Loop
+                    FileClose(Ofich2a)
 
                 End If
-            Catch
-
+            Catch ex As Exception
+                ' A line that cannot be read stops the run: nothing is written, signed or sent.
+                FileClose()
+                MessageBox.Show("Erreur lecture des fichiers de factures :" & vbCrLf & ex.Message, "Hélios", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
             End Try
 
 
@@ -424,9 +433,8 @@ Public Class PesRecettes
                             Application.DoEvents()
 
                             ' SendTo is concatenated directly, so it must end with a path
-                            ' separator. The destination must not already exist, or File.Move
-                            ' throws. Only CryptographicException is caught around this, so an
-                            ' IOException leaves Trfrecette.
+                            ' separator. If the destination already exists, File.Move throws an
+                            ' IOException, which is reported below; the earlier file is kept.
                             System.IO.File.Move("C:\Helios\Signe" & Typrec & ".xml", SendTo & Typrec & ".xml")
                             Me.Refresh()
                             Threading.Thread.Sleep(1000)
@@ -444,6 +452,9 @@ Public Class PesRecettes
                         MessageBox.Show("Erreur lors de la signature du document XML ou la clé n'est pas connectée", "Erreur signature", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
                 Catch ex As System.Security.Cryptography.CryptographicException
+                    MessageBox.Show("Erreur lors de la signature du document XML ou la clé n'est pas connectée", "Erreur signature", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Catch ex As IOException
+                    MessageBox.Show("Erreur lors de l'envoi du document XML :" & vbCrLf & ex.Message, "Hélios", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
                 ' Runs after every signing outcome handled above, including failure. Once the
                 ' signing branch is taken, no unsigned ASAP.xml stays in C:\Helios.

@@ -50,6 +50,28 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Sub Fichier_deja_dans_l_envoi_erreur_affichee_et_fichier_garde()
+        Dim essai As New Essai
+        essai.Al1(5) = "VRAI"
+        Dim envoye As String = Path.Combine(essai.Dossier, "envoi", "ASAP.xml")
+        File.WriteAllText(envoye, "envoi precedent")
+        essai.Lance()
+        Assert.StartsWith("Hélios:Erreur lors de l'envoi du document XML :", Assert.Single(essai.Messages))
+        Assert.Equal("envoi precedent", File.ReadAllText(envoye))
+        Assert.True(Signature.VerifyXmlFile(Essai.Signe, "Signataire ASAP Test"))
+    End Sub
+
+    <Fact>
+    Sub Ligne_de_facture_illisible_rien_n_est_ecrit()
+        Dim essai As New Essai
+        essai.Al1(5) = "VRAI"
+        essai.Lignes(0)(8) = ""
+        Assert.Null(essai.Lance())
+        Assert.StartsWith("Hélios:Erreur lecture des fichiers de factures :", Assert.Single(essai.Messages))
+        Assert.Empty(Directory.GetFiles(Path.Combine(essai.Dossier, "envoi")))
+    End Sub
+
+    <Fact>
     Sub Sans_RecetteAl_rien_n_est_ecrit()
         Dim essai As New Essai With {.AvecRecetteAl = False}
         Assert.Null(essai.Lance())
