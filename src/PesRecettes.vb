@@ -838,7 +838,7 @@ Public Class PesRecettes
         Loop
         ' With transfer flag "O", the content becomes an empty byte array. Only the metadata below
         ' is sent.
-        If TTransfert = "O" Then fichier.Value = sr.ReadBytes(CType("0", Integer))
+        If TTransfert = "O" Then fichier.Value = sr.ReadBytes(0)
         sr.Close()
 
         PJ.Contenu.Fichier = fichier
