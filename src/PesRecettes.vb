@@ -302,12 +302,10 @@ Public Class PesRecettes
                     aAller.PES_Facture.Emetteur.Adresse.CodPays.V = dsp(17)
                     ' Field 18 must be numeric, or CInt throws.
                     aAller.PES_Facture.Emetteur.Adresse.CodRes.V = CInt(dsp(18))
-                    Dim chaine As String
-                    chaine = dsp(20)
 
                     ' Only "0", "1" and "2" set TypAdr. Any other text, including " 1" with a
                     ' space, leaves it unset.
-                    Select Case chaine
+                    Select Case dsp(20)
                         Case "0"
                             aAller.PES_Facture.Emetteur.Adresse.TypAdr.V = TTypAdrV.Item00
                         Case "1"
